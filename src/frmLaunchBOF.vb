@@ -174,6 +174,7 @@ Public Class frmLaunchBOF
 
     Private Sub InsertaRegistro()
         Dim id As String
+        Dim int As Integer
         Dim REG As SqlConnection = DbConn()
         Dim REG2 As SqlConnection = DbConn()
         Dim REGCOM1 As SqlCommand
@@ -294,6 +295,7 @@ Public Class frmLaunchBOF
 
     Private Sub Analizador()
         Dim strsql As String
+        Dim int As Integer
         Dim cumplido As Boolean = True
         Dim REG As SqlConnection = DbConn()
         Dim REGCOM As SqlCommand
