@@ -10,6 +10,7 @@ Module modAnt
     Public Function DbConn() As SqlConnection
 
         Dim strConexion As String = "data source=mssql2.gear.host;initial catalog=YOUR_DATABASE;password=YOUR_PASSWORD;persist security info=True;user id=YOUR_USER_ID;packet size=4096"
+        If Len(Environ("ANT_CONEXION")) > 0 Then strConexion = Environ("ANT_CONEXION")
 
         If Len(strConexion) = 0 Then
             MessageBox.Show("Imposible conectarse a la base de datos", "Error de conexión", MessageBoxButtons.OK, MessageBoxIcon.Error)
@@ -25,10 +26,10 @@ Module modAnt
         Catch sqlex As SqlException
             Try
                 ' The 32-bit Program Files folder is tried first, then the native one.
-                Process.Start(Environment.GetFolderPath(Environment.SpecialFolder.ProgramFilesX86) & "\Sample Vendor\" & strCarpeta & "\" & strEjecutable)
+                Process.Start(Environment.GetFolderPath(Environment.SpecialFolder.ProgramFilesX86) & "\VELVERO Technology Company\" & strCarpeta & "\" & strEjecutable)
             Catch appex As Exception
                 Try
-                    Process.Start(Environment.GetFolderPath(Environment.SpecialFolder.ProgramFiles) & "\Sample Vendor\" & strCarpeta & "\" & strEjecutable)
+                    Process.Start(Environment.GetFolderPath(Environment.SpecialFolder.ProgramFiles) & "\VELVERO Technology Company\" & strCarpeta & "\" & strEjecutable)
                 Catch appex2 As Exception
                     MessageBox.Show("El sistema no puede iniciar.", "ERROR", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 End Try
