@@ -3,7 +3,10 @@
 ' itself, so that a run can see that the launcher started it.
 Module Program
     Sub Main()
-        Dim folder As String = System.IO.Path.GetDirectoryName(GetType(Program).Assembly.Location)
+        ' Started by the launcher under Mono with a backslash path, the location reads "<cwd>/\folder\file.exe".
+        Dim location As String = GetType(Program).Assembly.Location
+        If location.Contains("/\") Then location = location.Substring(location.IndexOf("/\") + 1).Replace("\"c, "/"c)
+        Dim folder As String = System.IO.Path.GetDirectoryName(location)
         System.IO.File.AppendAllText(System.IO.Path.Combine(folder, "started.txt"), DateTime.Now.ToString("o") & Environment.NewLine)
     End Sub
 End Module
