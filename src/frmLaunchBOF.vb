@@ -216,6 +216,7 @@ Public Class frmLaunchBOF
                                 Catch ex As Exception
                                     trans.Rollback()
                                     REG.Close()
+                                    REG2.Close()
                                     MessageBox.Show("Ocurrió el siguiente error: '" & ex.Message & "'.", "ERROR", MessageBoxButtons.OK, MessageBoxIcon.Hand)
                                     Exit Sub
                                 End Try
@@ -258,13 +259,14 @@ Public Class frmLaunchBOF
                                 Catch ex As Exception
                                     trans.Rollback()
                                     REG.Close()
+                                    REG2.Close()
                                     MessageBox.Show("Ocurrió el siguiente error: '" & ex.Message & "'.", "ERROR", MessageBoxButtons.OK, MessageBoxIcon.Hand)
                                     Exit Sub
                                 End Try
                             End If
                         End While
                     Catch ex As Exception
-                        data.Close()
+                        If data IsNot Nothing Then data.Close()
                         REG.Close()
                         REG2.Close()
                         MessageBox.Show("Ocurrió el siguiente error: '" & ex.Message & "'.", "ERROR", MessageBoxButtons.OK, MessageBoxIcon.Hand)
@@ -276,6 +278,7 @@ Public Class frmLaunchBOF
             trans.Commit()
             data.Close()
             REG.Close()
+            REG2.Close()
 
             For int = 0 To i - 1
                 If v(int) Then
@@ -299,7 +302,7 @@ Public Class frmLaunchBOF
         Dim cumplido As Boolean = True
         Dim REG As SqlConnection = DbConn()
         Dim REGCOM As SqlCommand
-        Dim data As SqlDataReader
+        Dim data As SqlDataReader = Nothing
         If Not REG Is Nothing Then
             REGCOM = New SqlCommand
             REGCOM.Connection = REG
@@ -368,7 +371,7 @@ Public Class frmLaunchBOF
                         lblInformacion.Text = lblInformacion.Text & " " & data.Item("laundes_descripcion") & vbNewLine
                     End While
                 Catch ex As Exception
-                    data.Close()
+                    If data IsNot Nothing Then data.Close()
                     REG.Close()
                     MessageBox.Show("Ocurrió un error con el servidor. " & ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Hand)
                 End Try
@@ -388,6 +391,7 @@ Public Class frmLaunchBOF
     End Sub
 
     Private Sub btnAceptar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnAceptar.Click
+        If bgwDescarga.IsBusy Then Exit Sub
         If MessageBox.Show("Desea guardar la información?", "GUARDAR", MessageBoxButtons.YesNo, MessageBoxIcon.Question) = DialogResult.Yes Then
             If Len(txtUsuario.Text) = 0 Then
                 MessageBox.Show("Falta especificar el nombre del usuario.", "FALTA INFORMACION", MessageBoxButtons.OK, MessageBoxIcon.Hand)
@@ -421,7 +425,7 @@ Public Class frmLaunchBOF
 
             data = REGCOM.ExecuteReader
             While data.Read
-                pbLaun.Value = 0
+                pbLaun.Invoke(Sub() pbLaun.Value = 0)
 
                 Dim myResponse As System.Net.HttpWebResponse
                 Dim myWebRequest As System.Net.HttpWebRequest
@@ -450,9 +454,9 @@ Public Class frmLaunchBOF
                             Dim FSC As System.Security.AccessControl.DirectorySecurity = infoReader.GetAccessControl()
 
                             Try
-                                FSC.AddAccessRule(New System.Security.AccessControl.FileSystemAccessRule("Todos", System.Security.AccessControl.FileSystemRights.FullControl, System.Security.AccessControl.AccessControlType.Allow))
+                                FSC.AddAccessRule(New System.Security.AccessControl.FileSystemAccessRule("Todos", System.Security.AccessControl.FileSystemRights.ReadAndExecute, System.Security.AccessControl.AccessControlType.Allow))
                             Catch ex As Exception
-                                FSC.AddAccessRule(New System.Security.AccessControl.FileSystemAccessRule("Everyone", System.Security.AccessControl.FileSystemRights.FullControl, System.Security.AccessControl.AccessControlType.Allow))
+                                FSC.AddAccessRule(New System.Security.AccessControl.FileSystemAccessRule("Everyone", System.Security.AccessControl.FileSystemRights.ReadAndExecute, System.Security.AccessControl.AccessControlType.Allow))
                             End Try
                             infoReader.SetAccessControl(FSC)
                         Catch ex As Exception
@@ -473,9 +477,9 @@ Public Class frmLaunchBOF
                             infoReader = New System.IO.DirectoryInfo(System.Environment.GetFolderPath(System.Environment.SpecialFolder.ProgramFiles) & "\VELVERO Technology Company\" & strCarpeta & "\UPDATE\")
                             Dim FSC As System.Security.AccessControl.DirectorySecurity = infoReader.GetAccessControl()
                             Try
-                                FSC.AddAccessRule(New System.Security.AccessControl.FileSystemAccessRule("Todos", System.Security.AccessControl.FileSystemRights.FullControl, System.Security.AccessControl.AccessControlType.Allow))
+                                FSC.AddAccessRule(New System.Security.AccessControl.FileSystemAccessRule("Todos", System.Security.AccessControl.FileSystemRights.ReadAndExecute, System.Security.AccessControl.AccessControlType.Allow))
                             Catch ex As Exception
-                                FSC.AddAccessRule(New System.Security.AccessControl.FileSystemAccessRule("Everyone", System.Security.AccessControl.FileSystemRights.FullControl, System.Security.AccessControl.AccessControlType.Allow))
+                                FSC.AddAccessRule(New System.Security.AccessControl.FileSystemAccessRule("Everyone", System.Security.AccessControl.FileSystemRights.ReadAndExecute, System.Security.AccessControl.AccessControlType.Allow))
                             End Try
                             infoReader.SetAccessControl(FSC)
                         Catch ex As Exception
@@ -523,10 +527,11 @@ Public Class frmLaunchBOF
                 End If
 
                 'Prepara el archivo zip y carga el stream de datos
+                Dim iStream As System.IO.FileStream = Nothing
                 Try
                     Dim iFileSize As Long = myResponse.ContentLength
-                    Dim iStream As New System.IO.FileStream(System.Environment.GetFolderPath(System.Environment.SpecialFolder.ProgramFilesX86) & "\VELVERO Technology Company\" & strCarpeta & "\UPDATE\" & data.Item("laundes_archivo"), System.IO.FileMode.Create)
-                    Dim iRead As Integer = 0
+                    iStream = New System.IO.FileStream(System.Environment.GetFolderPath(If(x86, System.Environment.SpecialFolder.ProgramFilesX86, System.Environment.SpecialFolder.ProgramFiles)) & "\VELVERO Technology Company\" & strCarpeta & "\UPDATE\" & data.Item("laundes_archivo"), System.IO.FileMode.Create)
+                    Dim iRead As Long = 0
                     Dim iBytes As Integer
                     Dim iTimer As New Stopwatch()
                     'Te dice, cada cuanto se actualiza el progressbar.
@@ -548,7 +553,7 @@ Public Class frmLaunchBOF
                         'Calcular porcentaje / barra de progreso / reporte de progreso.
                         Dim intpercent As Short = (iRead * 100) / iFileSize
                         'establecer el progreso del progressbar.
-                        pbLaun.Value = intpercent
+                        pbLaun.Invoke(Sub() pbLaun.Value = intpercent)
                         'Escribir en el disco.
                         If iBytes = 0 Then
                             Exit While
@@ -570,12 +575,19 @@ Public Class frmLaunchBOF
                     myResponse.GetResponseStream().Close()
                     iStream.Close()
                 Catch ex As Exception
+                    myResponse.Close()
+                    If iStream IsNot Nothing Then iStream.Close()
+                    btnAct.Enabled = False
+                    btnTarde.Select()
+                    btnTarde.Focus()
                     MessageBox.Show(ex.Message)
+                    REG.Close()
+                    Exit Sub
                 End Try
 
                 Dim strFileName As String = data.Item("laundes_archivo")
                 'Se crea una variable inputstream.
-                Dim s As New ZipInputStream(File.OpenRead(System.Environment.GetFolderPath(System.Environment.SpecialFolder.ProgramFilesX86) & "\VELVERO Technology Company\" & strCarpeta & "\UPDATE\" & strFileName))
+                Dim s As New ZipInputStream(File.OpenRead(System.Environment.GetFolderPath(If(x86, System.Environment.SpecialFolder.ProgramFilesX86, System.Environment.SpecialFolder.ProgramFiles)) & "\VELVERO Technology Company\" & strCarpeta & "\UPDATE\" & strFileName))
                 While True
                     'Asigna una entrada al zip stream
                     Dim theEntry As ZipEntry = s.GetNextEntry()
@@ -623,6 +635,8 @@ Public Class frmLaunchBOF
                             btnAct.Enabled = False
                             btnTarde.Select()
                             btnTarde.Focus()
+                            s.Close()
+                            REG.Close()
                             Exit Sub
                         End If
                     End If
@@ -737,6 +751,7 @@ Public Class frmLaunchBOF
     End Sub
 
     Private Sub btnAct_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnAct.Click
+        If bgwDescarga.IsBusy Then Exit Sub
         lblAviso.Text = "Descargando actualizacion..."
         bgwDescarga.RunWorkerAsync()
     End Sub

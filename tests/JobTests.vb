@@ -114,13 +114,21 @@ Public Class JobTests
             Directory.CreateDirectory(Launcher.Install & "Reportes/Ventas")
             File.WriteAllText(Launcher.Install & "Reportes/Ventas/ventas.rpt", "1")
             Dim program = File.ReadAllBytes(Launcher.Install & strEjecutable)
-            l.Pending("Programa", l.Serve(strEjecutable, program, "LEEME.txt", "version 2"))
+            ' Over 21 MB, read in many parts under the progress bar.
+            Dim big(22000000) As Byte
+            Call New Random(1).NextBytes(big)
+            l.Pending("Programa", l.Serve(strEjecutable, program, "LEEME.txt", "version 2", "datos.bin", big))
             l.Pending("Reportes", l.Serve("ventas.rpt", "2"), "rep.zip", "ventas.rpt", "rpt", "Ventas\")
             l.Start()
-            l.Ui(Sub() l.Form.btnAct.PerformClick())
+            ' A second click while the download runs does nothing.
+            l.Ui(Sub()
+                     l.Form.btnAct.PerformClick()
+                     l.Form.btnAct.PerformClick()
+                 End Sub)
             Assert.True(l.Exited())
             Assert.Empty(l.Messages)
             Assert.Equal("version 2", File.ReadAllText(Launcher.Install & "LEEME.txt"))
+            Assert.True(big.SequenceEqual(File.ReadAllBytes(Launcher.Install & "datos.bin")))
             Assert.Equal("2", File.ReadAllText(Launcher.Install & "Reportes/Ventas/ventas.rpt"))
             Assert.Equal(program, File.ReadAllBytes(Launcher.Install & "UPDATE/" & strEjecutable))
             Assert.Equal("1", File.ReadAllText(Launcher.Install & "UPDATE/ventas.rpt"))
@@ -142,6 +150,25 @@ Public Class JobTests
             l.Ui(Sub() l.Form.btnAct.PerformClick())
             Assert.StartsWith("An Error occurred While downloading file.", l.WaitMessages(1).Single())
             Assert.False(l.Ui(Function() l.Form.btnAct.Enabled))
+            Assert.Equal("0", Setting("VERSION"))
+        End Using
+    End Sub
+
+    <Fact>
+    Sub ADownloadCutShortInstallsNothing()
+        Using l As New Launcher()
+            l.Registered(2)
+            Directory.CreateDirectory(Launcher.Install & "UPDATE")
+            Dim part(100000) As Byte
+            Call New Random(1).NextBytes(part)
+            l.Cut = True
+            l.Pending("Programa", l.Serve("LEEME.txt", "version 2", "datos.bin", part))
+            l.Start()
+            l.Ui(Sub() l.Form.btnAct.PerformClick())
+            Assert.Single(l.WaitMessages(1))
+            Assert.True(l.Idle())
+            Assert.False(l.Ui(Function() l.Form.btnAct.Enabled))
+            Assert.False(File.Exists(Launcher.Install & "LEEME.txt"))
             Assert.Equal("0", Setting("VERSION"))
         End Using
     End Sub

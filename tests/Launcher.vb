@@ -25,7 +25,9 @@ Public Class Launcher
     ReadOnly ended As New ManualResetEvent(False)
     Shared ReadOnly starts As New Concurrent.BlockingCollection(Of Launcher)
     Shared ReadOnly window As Thread = WindowThread()
-    ReadOnly webs As New List(Of HttpListener)
+    ReadOnly webs As New List(Of TcpListener)
+    ' Set, the update server resets the connection halfway through each archive.
+    Public Cut As Boolean
 
     ' A fresh start: only the given activation record, the install folder, an empty database.
     Sub New(Optional activation As String = "EMPRESA UNO:LIC1", Optional database As Boolean = True)
@@ -124,6 +126,16 @@ Public Class Launcher
         Return Messages
     End Function
 
+    ' True once the launcher's download worker has ended.
+    Function Idle() As Boolean
+        Dim worker = CType(GetType(frmLaunchBOF).GetField("_bgwDescarga", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(Form), ComponentModel.BackgroundWorker)
+        Dim until = DateTime.Now.AddSeconds(30)
+        While worker.IsBusy AndAlso DateTime.Now < until
+            Thread.Sleep(100)
+        End While
+        Return Not worker.IsBusy
+    End Function
+
     ' True once the main program's stand-in has written its line.
     Function Started(Optional folder As String = Install) As Boolean
         Dim until = DateTime.Now.AddSeconds(30)
@@ -177,25 +189,29 @@ Public Class Launcher
             Next
         End Using
         Dim content = zip.ToArray()
-        Dim prefix = "http://127.0.0.1:" & FreePort() & "/"
-        Dim web As New HttpListener()
-        web.Prefixes.Add(prefix)
+        Dim web As New TcpListener(IPAddress.Loopback, 0)
         web.Start()
         webs.Add(web)
         Dim serving As New Thread(Sub()
                                       Try
                                           Do
-                                              Dim context = web.GetContext()
-                                              context.Response.ContentLength64 = content.Length
-                                              context.Response.OutputStream.Write(content, 0, content.Length)
-                                              context.Response.Close()
+                                              Using client = web.AcceptSocket()
+                                                  Dim stream As New NetworkStream(client)
+                                                  Dim request As New StreamReader(stream)
+                                                  While request.ReadLine() <> ""
+                                                  End While
+                                                  Dim head = Text.Encoding.ASCII.GetBytes("HTTP/1.1 200 OK" & vbCrLf & "Content-Length: " & content.Length & vbCrLf & vbCrLf)
+                                                  stream.Write(head, 0, head.Length)
+                                                  stream.Write(content, 0, If(Cut, content.Length \ 2, content.Length))
+                                                  If Cut Then client.LingerState = New LingerOption(True, 0)
+                                              End Using
                                           Loop
                                       Catch ex As Exception
                                       End Try
                                   End Sub)
         serving.IsBackground = True
         serving.Start()
-        Return prefix & "upd.zip"
+        Return "http://127.0.0.1:" & CType(web.LocalEndpoint, IPEndPoint).Port & "/upd.zip"
     End Function
 
     Sub Dispose() Implements IDisposable.Dispose
@@ -204,7 +220,7 @@ Public Class Launcher
             ended.WaitOne(30000)
         End If
         For Each listener In webs
-            listener.Close()
+            listener.Stop()
         Next
         If server IsNot Nothing Then server.Kill()
         If dataFolder IsNot Nothing AndAlso Directory.Exists(dataFolder) Then Directory.Delete(dataFolder, True)
