@@ -16,8 +16,8 @@ Public Class frmLaunchBOF
     Dim j As Integer = 0
     Dim version As Integer
     Dim strComputerName As String = My.Computer.Name
-    Dim v(15) As Boolean
-    Dim a As Integer
+    Dim sinRegistro(15) As Boolean
+    Dim indiceAct As Integer
     Dim versionAct(15) As Integer
     Dim actual As Integer = 0
     Dim bDescarga As Boolean = False
@@ -90,23 +90,23 @@ Public Class frmLaunchBOF
     'Obtener la licencia
     Private Sub ExtraerLicencia()
         Dim int As Integer = 1
-        Dim a As String = ""
+        Dim strActivacion As String = ""
         Dim temp As String = ""
 
         intRazonesSociales = Len(GetSetting("ANT", "SystemInfo", strProducto, ""))
-        a = GetSetting("ANT", "SystemInfo", strProducto, "")
+        strActivacion = GetSetting("ANT", "SystemInfo", strProducto, "")
 
         While int <= intRazonesSociales
-            If Mid(a, int, 1) <> "@" And Mid(a, int, 1) <> ":" And int <> intRazonesSociales Then
-                temp = temp + Mid(a, int, 1)
+            If Mid(strActivacion, int, 1) <> "@" And Mid(strActivacion, int, 1) <> ":" And int <> intRazonesSociales Then
+                temp = temp + Mid(strActivacion, int, 1)
             Else
-                If Mid(a, int, 1) = ":" Then
+                If Mid(strActivacion, int, 1) = ":" Then
                     razonSocial(i) = temp
                     temp = ""
                     i = i + 1
                 Else
-                    If Mid(a, int, 1) <> "@" Then
-                        temp = temp + Mid(a, int, 1)
+                    If Mid(strActivacion, int, 1) <> "@" Then
+                        temp = temp + Mid(strActivacion, int, 1)
                     Else
                         temp = temp
                     End If
@@ -120,7 +120,7 @@ Public Class frmLaunchBOF
             int = int + 1
         End While
 
-        Dim tech_lic As Integer
+        Dim registros As Integer
         Dim REGCOM As SqlCommand
         Dim REG As SqlConnection = DbConn()
         Dim trans As SqlTransaction
@@ -137,17 +137,17 @@ Public Class frmLaunchBOF
                 REGCOM.Parameters.AddWithValue("@licencia", If(licencia(int), ""))
                 REGCOM.Parameters.AddWithValue("@maquina", strComputerName)
                 Try
-                    tech_lic = REGCOM.ExecuteScalar()
+                    registros = REGCOM.ExecuteScalar()
                 Catch ex As Exception
                     trans.Rollback()
                     REG.Close()
                     MessageBox.Show("Ocurrió el siguiente error: '" & ex.Message & "'.", "ERROR", MessageBoxButtons.OK, MessageBoxIcon.Hand)
                     Exit Sub
                 End Try
-                If tech_lic = 0 Then
-                    v(int) = True
+                If registros = 0 Then
+                    sinRegistro(int) = True
                 Else
-                    v(int) = False
+                    sinRegistro(int) = False
                 End If
             Next
         Else
@@ -158,7 +158,7 @@ Public Class frmLaunchBOF
         Dim regCrear As Boolean = False
 
         For int = 0 To i - 1
-            If v(int) Then
+            If sinRegistro(int) Then
                 regCrear = True
             End If
         Next
@@ -192,7 +192,7 @@ Public Class frmLaunchBOF
 
             Dim strsql As String
             For int = 0 To i - 1
-                If v(int) Then
+                If sinRegistro(int) Then
                     strsql = "SELECT pais_id,u.techusu_id as tech FROM "
                     strsql = strsql & "lanrania_com_ant.tech_usuario u, "
                     strsql = strsql & "[lanrania_com_ant].[tech_licencia] l "
@@ -281,7 +281,7 @@ Public Class frmLaunchBOF
             REG2.Close()
 
             For int = 0 To i - 1
-                If v(int) Then
+                If sinRegistro(int) Then
                     Call SaveSetting("ANT", strNombreKeyTabla(int), "VERSION", "0")
                     Call SaveSetting("ANT", strNombreKeyTabla(int), "NOMVERSION", "BackOffice 1.1")
                 End If
@@ -308,7 +308,7 @@ Public Class frmLaunchBOF
             REGCOM.Connection = REG
             strsql = ""
             For int = 0 To i - 1
-                If Not v(int) Then
+                If Not sinRegistro(int) Then
                     version = GetSetting("ANT", strNombreKeyTabla(int), "VERSION", "0")
                     strsql = "SELECT  ISNULL(MAX(launch_version),0) FROM launcher "
                     strsql = strsql & " WHERE launch_licencia=@licencia"
@@ -333,7 +333,7 @@ Public Class frmLaunchBOF
                                 REG.Close()
                                 MessageBox.Show("Ocurrió un error con el servidor.", "Error", MessageBoxButtons.OK, MessageBoxIcon.Hand)
                             End Try
-                            a = int
+                            indiceAct = int
                         End If
                     Catch ex As Exception
                         REG.Close()
@@ -381,8 +381,8 @@ Public Class frmLaunchBOF
                 lblAviso.Visible = True
                 pbLaun.Visible = True
 
-                lblVersionT.Text = GetSetting("ANT", strNombreKeyTabla(a), "NOMVERSION", strCarpeta & " 1.1")
-                lblRazonSocial.Text = razonSocial(a)
+                lblVersionT.Text = GetSetting("ANT", strNombreKeyTabla(indiceAct), "NOMVERSION", strCarpeta & " 1.1")
+                lblRazonSocial.Text = razonSocial(indiceAct)
 
             End If
             REG.Close()
@@ -679,9 +679,9 @@ Public Class frmLaunchBOF
 
     Private Sub bgwDescarga_RunWorkerCompleted(ByVal sender As System.Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles bgwDescarga.RunWorkerCompleted
         If bDescarga And actGeneral = False Then
-            Call SaveSetting("ANT", strNombreKeyTabla(a), "VERSION", versionAct(a))
+            Call SaveSetting("ANT", strNombreKeyTabla(indiceAct), "VERSION", versionAct(indiceAct))
             If Len(nombreVersion) > 0 Then
-                Call SaveSetting("ANT", strNombreKeyTabla(a), "NOMVERSION", nombreVersion)
+                Call SaveSetting("ANT", strNombreKeyTabla(indiceAct), "NOMVERSION", nombreVersion)
             End If
             Dim REG As SqlConnection = DbConn()
             If Not REG Is Nothing Then
