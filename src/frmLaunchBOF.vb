@@ -107,8 +107,6 @@ Public Class frmLaunchBOF
                 Else
                     If Mid(strActivacion, int, 1) <> "@" Then
                         temp = temp + Mid(strActivacion, int, 1)
-                    Else
-                        temp = temp
                     End If
 
                     licencia(j) = temp
@@ -319,7 +317,7 @@ Public Class frmLaunchBOF
                     REGCOM.Parameters.AddWithValue("@licencia", If(licencia(int), ""))
                     REGCOM.Parameters.AddWithValue("@maquina", strComputerName)
                     Try
-                        versionAct(int) = CInt(CStr(REGCOM.ExecuteScalar()))
+                        versionAct(int) = CInt(REGCOM.ExecuteScalar())
                         If version < versionAct(int) Then
                             cumplido = False
                             strsql = "SELECT  launch_id FROM launcher "
@@ -547,7 +545,7 @@ Public Class frmLaunchBOF
                         'Crear un arreglo a de 4kb para procesar la transferencia.
                         Dim iInBuff() As Byte = New Byte(4095) {}
                         'Crear un arreglo de bytes para recuperar los de internet.
-                        iBytes = myResponse.GetResponseStream().Read(iInBuff, 0, 4096)
+                        iBytes = myResponse.GetResponseStream().Read(iInBuff, 0, iInBuff.Length)
                         'Calcular el tamaño del archivo.
                         iRead += iBytes
                         'Calcular porcentaje / barra de progreso / reporte de progreso.
@@ -565,7 +563,7 @@ Public Class frmLaunchBOF
                         'Si han escrito 5 bytes.
                         If bytesDescargado >= 5 Then
                             'Establecer velocidad
-                            vel = 4096 * 5 / (iTimer.ElapsedMilliseconds / 1000)
+                            vel = iInBuff.Length * 5 / (iTimer.ElapsedMilliseconds / 1000)
                             'Resetear el timer
                             iTimer.Reset()
                             'Reiniciar el contador.
@@ -650,11 +648,11 @@ Public Class frmLaunchBOF
                         streamWriter = File.Create(fileName)
                     End Try
                     Dim size As Integer
-                    Dim data2() As Byte = New [Byte](2048) {}
+                    Dim buffer() As Byte = New Byte(2048) {}
                     Do
-                        size = s.Read(data2, 0, data2.Length)
+                        size = s.Read(buffer, 0, buffer.Length)
                         If size > 0 Then
-                            streamWriter.Write(data2, 0, size)
+                            streamWriter.Write(buffer, 0, size)
                         Else
                             Exit Do
                         End If
