@@ -534,7 +534,7 @@ Public Class frmLaunchBOF
                     Dim iTimer As New Stopwatch()
                     'Te dice, cada cuanto se actualiza el progressbar.
                     Dim vel As Double = -1
-                    Dim bytesDescargado As Integer = 0
+                    Dim bloquesDescargados As Integer = 0
                     While True
                         'Se salta si se ha cancelado el bgw
                         If bgwDescarga.CancellationPending Then
@@ -559,15 +559,15 @@ Public Class frmLaunchBOF
                         iStream.Write(iInBuff, 0, iBytes)
                         'Detener el timer.
                         iTimer.Stop()
-                        bytesDescargado += 1
-                        'Si han escrito 5 bytes.
-                        If bytesDescargado >= 5 Then
+                        bloquesDescargados += 1
+                        'Si se han escrito 5 bloques.
+                        If bloquesDescargados >= 5 Then
                             'Establecer velocidad
                             vel = iInBuff.Length * 5 / (iTimer.ElapsedMilliseconds / 1000)
                             'Resetear el timer
                             iTimer.Reset()
                             'Reiniciar el contador.
-                            bytesDescargado = 0
+                            bloquesDescargados = 0
                         End If
                     End While
                     myResponse.GetResponseStream().Close()
