@@ -1,5 +1,5 @@
-' One test a job of the launcher, then the rules and error paths that the jobs rest on.
-Public Class JobTests
+' The launcher's window: one test for each of its tasks, then the rules and error paths they rest on.
+Public Class LauncherTests
 
     Function Setting(key As String) As String
         Return GetSetting("ANT", strProducto & "LIC1", key, "")
